@@ -63,27 +63,27 @@ Namespace Global.System.Data.OleDb
             Dim _Format = Text.RegularExpressions.Regex.Match(If(_Schemat.ContainsKey("Format"), _Schemat("Format"), ""), "^Delimited\((.)\)$")
             Dim _Separator As Char = If(_Format.Success, _Format.Groups(1).Value, ","c)
 
-            Dim _Wiersze = IO.File.ReadAllLines(IO.Path.Combine(_Polecenie.Connection.Folder, _Plik), Text.Encoding.UTF8).Where(Function(l) l.Trim() <> "").ToList()
-            If _Schemat.ContainsKey("ColNameHeader") AndAlso CBool(_Schemat("ColNameHeader")) AndAlso _Wiersze.Count > 0 Then _Wiersze.RemoveAt(0)
+            Dim _Linie = IO.File.ReadAllLines(IO.Path.Combine(_Polecenie.Connection.Folder, _Plik), Text.Encoding.UTF8).Where(Function(l) l.Trim() <> "")
+            If _Schemat.ContainsKey("ColNameHeader") AndAlso CBool(_Schemat("ColNameHeader")) Then _Linie = _Linie.Skip(1)
+            Dim _Wiersze As List(Of String()) = _Linie.Take(_Ile).Select(Function(l) l.Split(_Separator)).ToList()
 
             ' Nazwy kolumn z wpisów ColN, bez cudzysłowów; kolumna bez wpisu to FN.
             Dim _Kolumny As New List(Of DataColumn)
-            Dim _IleKolumn As Integer = Math.Max(_Schemat.Keys.Where(Function(k) k Like "Col#*").Count(), If(_Wiersze.Count > 0, _Wiersze.Max(Function(w) w.Split(_Separator).Length), 0))
+            Dim _IleKolumn As Integer = Math.Max(_Schemat.Keys.Where(Function(k) k Like "Col#*").Count(), If(_Wiersze.Count > 0, _Wiersze.Max(Function(w) w.Length), 0))
             For i As Integer = 1 To _IleKolumn
                 Dim _Nazwa As String = "F" & i
                 If _Schemat.ContainsKey("Col" & i) Then _Nazwa = Text.RegularExpressions.Regex.Match(_Schemat("Col" & i), "^""([^""]*)""|^\S+").Value.Trim(""""c)
                 _Kolumny.Add(If(dataTable.Columns(_Nazwa), dataTable.Columns.Add(_Nazwa)))
             Next
 
-            For Each _Wiersz As String In _Wiersze.Take(_Ile)
+            For Each _Pola As String() In _Wiersze
                 Dim _Nowy As DataRow = dataTable.NewRow()
-                Dim _Pola As String() = _Wiersz.Split(_Separator)
                 For i As Integer = 0 To _Pola.Length - 1
                     If _Pola(i) <> "" Then _Nowy(_Kolumny(i)) = _Pola(i)
                 Next
                 dataTable.Rows.Add(_Nowy)
             Next
-            Return Math.Min(_Ile, _Wiersze.Count)
+            Return _Wiersze.Count
         End Function
     End Class
 
