@@ -43,7 +43,7 @@ Public Module ReceiptCsvImporter
                 str = stream.ReadToEnd()
                 ' Bare LF line ends are written as CRLF in the temporary copy that the text driver
                 ' reads.
-                str = str.Replace(vbLf, vbCrLf)
+                str = str.Replace(vbCrLf, vbLf).Replace(vbLf, vbCrLf)
                 stream.Close()
                 ' The copy and schema.ini must sit in the same folder, because the connection's
                 ' Data Source is that folder and the table name is the file name.

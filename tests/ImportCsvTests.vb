@@ -37,8 +37,9 @@ Public Class ImportCsvTests
 
     <Fact>
     Public Sub Paragony_w_dokumentach_wg_numeru()
-        Dim _Okno = Wczytaj("P/3;2026-03-07;;25.00;;Anna Nowak;karta" & vbLf & "P/1;2026-03-05;;12.50;;Jan Kowalski;gotówka" & vbLf &
-                            ";2026-03-05;;99;;X;Y" & vbLf & "P/2;2026-03-06;;10;;Firma;przelew" & vbLf & "P/1;2026-03-05;;5;;Jan Kowalski;gotówka")
+        ' Wiersze z końcem CRLF, jak w plikach z Windows.
+        Dim _Okno = Wczytaj("P/3;2026-03-07;;25.00;;Anna Nowak;karta" & vbCrLf & "P/1;2026-03-05;;12.50;;Jan Kowalski;gotówka" & vbCrLf &
+                            ";2026-03-05;;99;;X;Y" & vbCrLf & "P/2;2026-03-06;;10;;Firma;przelew" & vbCrLf & "P/1;2026-03-05;;5;;Jan Kowalski;gotówka" & vbCrLf)
         Dim _Dok = _Dokumenty.Dokumenty_VAT
         Assert.Equal({"P/1", "P/2", "P/3"}, _Dok.Select(Function(d) d.NrDokumentu))
         Assert.Equal({#3/5/2026#, #3/5/2026#}, {_Dok(0).DataWystawienia, _Dok(0).DataOperacji})

@@ -1,7 +1,7 @@
 ' Zastępstwo sterownika tekstowego OLE DB (Microsoft ACE OLEDB 12.0), którego Mono nie ma: wykonuje
 ' "SELECT [TOP n] * FROM [plik]" na pliku z folderu Data Source, opisanym w schema.ini
 ' (ColNameHeader, Format=Delimited(c), ColN=nazwa). Pola bez cudzysłowów (TextDelimiter=none),
-' każda kolumna jako tekst, plik w UTF-8.
+' każda kolumna jako tekst, plik w UTF-8, wiersze kończy CRLF.
 Namespace Global.System.Data.OleDb
 
     Public Class OleDbConnection
@@ -63,7 +63,7 @@ Namespace Global.System.Data.OleDb
             Dim _Format = Text.RegularExpressions.Regex.Match(If(_Schemat.ContainsKey("Format"), _Schemat("Format"), ""), "^Delimited\((.)\)$")
             Dim _Separator As Char = If(_Format.Success, _Format.Groups(1).Value, ","c)
 
-            Dim _Linie = IO.File.ReadAllLines(IO.Path.Combine(_Polecenie.Connection.Folder, _Plik), Text.Encoding.UTF8).Where(Function(l) l.Trim() <> "")
+            Dim _Linie = IO.File.ReadAllText(IO.Path.Combine(_Polecenie.Connection.Folder, _Plik), Text.Encoding.UTF8).Split({vbCrLf}, StringSplitOptions.None).Where(Function(l) l.Trim() <> "")
             If _Schemat.ContainsKey("ColNameHeader") AndAlso CBool(_Schemat("ColNameHeader")) Then _Linie = _Linie.Skip(1)
             Dim _Wiersze As List(Of String()) = _Linie.Take(_Ile).Select(Function(l) l.Split(_Separator)).ToList()
 
