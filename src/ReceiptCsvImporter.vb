@@ -168,10 +168,10 @@ Public Module ReceiptCsvImporter
                         End If
 
                         Dim _Pozycja As New JK_Struktury.Dokument_VAT_Class.Pozycja
-                        ' For example, "12.50" becomes "12,50", which CDbl reads as 12.5 under a
-                        ' comma-decimal culture. An empty or non-numeric value throws and aborts
-                        ' the whole load.
-                        _Pozycja.Netto = CDbl(_dt.Rows(l)("Wartosc netto").ToString().Replace(".", ","))
+                        ' A dot or comma becomes the culture's decimal separator, so "12.50" and
+                        ' "12,50" are both read as 12.5. An empty or non-numeric value throws and
+                        ' aborts the whole load.
+                        _Pozycja.Netto = CDbl(_dt.Rows(l)("Wartosc netto").ToString().Replace(",", ".").Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator))
                         ' The gross and VAT rate columns are not read. Every line gets zero VAT
                         ' with this fixed flag.
                         _Pozycja.StawkaVAT = 0

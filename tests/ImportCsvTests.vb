@@ -64,6 +64,12 @@ Public Class ImportCsvTests
         _Okno = Wczytaj("P/1;2026-03-05;;abc;;A;B")
         Assert.True(_Blad)
         Assert.False(_Okno.Button_Zapisz.Enabled)
+
+        ' Kultura z kropką dziesiętną: przecinek w kwocie to nadal znak dziesiętny.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Wczytaj("P/1;2026-03-05;;12,50;;A;B")
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("pl-PL")
+        Assert.Equal(12.5, _Dokumenty.Dokumenty_VAT(0).Pozycje(0).Netto)
     End Sub
 
 End Class
