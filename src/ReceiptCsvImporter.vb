@@ -47,12 +47,14 @@ Public Module ReceiptCsvImporter
                 stream.Close()
                 ' The copy and schema.ini must sit in the same folder, because the connection's
                 ' Data Source is that folder and the table name is the file name.
-                Dim file2 As New System.IO.StreamWriter(_openFileDialog.FileName.Replace(_openFileDialog.SafeFileName, "") & "tmp_plik.csv", False)
+                ' A new temporary folder leaves the user's own schema.ini and tmp_plik.csv untouched.
+                Dim _Folder As String = System.IO.Directory.CreateDirectory(System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.IO.Path.GetRandomFileName())).FullName & System.IO.Path.DirectorySeparatorChar
+                Dim file2 As New System.IO.StreamWriter(_Folder & "tmp_plik.csv", False)
                 file2.Write(str)
                 file2.Flush()
                 file2.Close()
 
-                Using fs As New System.IO.FileStream(_openFileDialog.FileName.Replace(_openFileDialog.SafeFileName, "") & "schema.ini", System.IO.FileMode.Create,
+                Using fs As New System.IO.FileStream(_Folder & "schema.ini", System.IO.FileMode.Create,
                                                      System.IO.FileAccess.Write)
                     Using stream3 As New System.IO.StreamWriter(fs)
                         With stream3
@@ -91,7 +93,7 @@ Public Module ReceiptCsvImporter
 
                 ' ACE OLEDB connection string
                 extendedProperties = "Text;HDR=Yes;IMEX=1;CharacterSet=65001"
-                connectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & _openFileDialog.FileName.Replace(_openFileDialog.SafeFileName, "") & ";Extended Properties=""" + extendedProperties + """"
+                connectionString = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & _Folder & ";Extended Properties=""" + extendedProperties + """"
                 ' SQL query
                 query = "SELECT " & IIf(JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo = True, " TOP  10 ", "") & " * FROM [" & "tmp_plik.csv" & "]   "
 
@@ -114,8 +116,9 @@ Public Module ReceiptCsvImporter
                 connection.Close()
                 connection.Dispose()
                 Try
-                    System.IO.File.Delete(_openFileDialog.FileName.Replace(_openFileDialog.SafeFileName, "") & "schema.ini")
-                    System.IO.File.Delete(_openFileDialog.FileName.Replace(_openFileDialog.SafeFileName, "") & "tmp_plik.csv")
+                    System.IO.File.Delete(_Folder & "schema.ini")
+                    System.IO.File.Delete(_Folder & "tmp_plik.csv")
+                    System.IO.Directory.Delete(_Folder)
                 Catch ex As Exception
                     ' A failed delete is swallowed, and the temporary files are left in the
                     ' folder.
