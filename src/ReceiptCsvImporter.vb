@@ -69,11 +69,10 @@ Public Module ReceiptCsvImporter
                             ' The quotes stay inside each name, so column names containing spaces
                             ' are written quoted. Every column is read as Text, and the net amount
                             ' is converted further down.
-                            Dim s As String() = """Numer paragonu"";""Data wystawienia"";""Wartosc brutto"";""Wartosc netto"";""Stawka VAT"";""Kontrahent"";""Forma platnosci""".Split(";"c)
+                            Dim columnNames As String() = """Numer paragonu"";""Data wystawienia"";""Wartosc brutto"";""Wartosc netto"";""Stawka VAT"";""Kontrahent"";""Forma platnosci""".Split(";"c)
 
-                            Dim selectedCount As Int32 = s.Length
-                            For i As Int32 = 1 To selectedCount
-                                .WriteLine("Col" & i & "=" & s(i - 1) & " Text Width 100")
+                            For i As Int32 = 1 To columnNames.Length
+                                .WriteLine("Col" & i & "=" & columnNames(i - 1) & " Text Width 100")
                             Next
 
                             .Close()
