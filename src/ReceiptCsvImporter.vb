@@ -56,8 +56,8 @@ Public Module ReceiptCsvImporter
 
                 Using fs As New System.IO.FileStream(_Folder & "schema.ini", System.IO.FileMode.Create,
                                                      System.IO.FileAccess.Write)
-                    Using stream3 As New System.IO.StreamWriter(fs)
-                        With stream3
+                    Using schemaWriter As New System.IO.StreamWriter(fs)
+                        With schemaWriter
 
                             .WriteLine("[tmp_plik.csv]")
                             .WriteLine("ColNameHeader=True")
