@@ -115,9 +115,7 @@ Public Module ReceiptCsvImporter
                 connection.Close()
                 connection.Dispose()
                 Try
-                    System.IO.File.Delete(_Folder & "schema.ini")
-                    System.IO.File.Delete(_Folder & "tmp_plik.csv")
-                    System.IO.Directory.Delete(_Folder)
+                    System.IO.Directory.Delete(_Folder, True)
                 Catch ex As Exception
                     ' A failed delete is swallowed, and the temporary files are left in the
                     ' folder.
